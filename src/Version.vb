@@ -1,0 +1,102 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Net.Cache
+
+Imports System.Reflection
+
+Imports System
+
+Module Version
+
+    '''''''''''''''
+    ' PUBLIC VARS
+    ''''''''''''''
+    Public PUBLIC_VERSION_ONLINE As String
+    Public PUBLIC_VERSION_EXE As String
+    '''''''''''''''''
+
+    Public PUBLIC_REDIRECT_URL As String = "https://www.redirect-host.example/redirect.php?id="
+    Public PUBLIC_WEBPAGE_FALLBACK As String = "https://www.app-home.example"
+
+    Public PUBLIC_WEBPAGE_URL As String
+    Public PUBLIC_VERSION_ONLINE_URL As String
+
+    '''' GET FILE stream
+    Public Function GET_FILE_STREAM(INPUT_FILE As String) As String
+        ' NoCacheNoStore makes every check reach the server rather than a cached copy.
+        Dim DOWNLOADER As New WebClient With {.CachePolicy = New Cache.RequestCachePolicy(Cache.RequestCacheLevel.NoCacheNoStore)}
+        Return DOWNLOADER.DownloadString(INPUT_FILE)
+    End Function
+
+    '''' get all infos
+    Public Async Sub ENVIRONMENT_CARE_INFOS()
+
+        Try
+
+            ' Cleared first so a failed lookup leaves the online version empty rather than stale.
+            PUBLIC_VERSION_ONLINE = ""
+            PUBLIC_VERSION_EXE = ""
+
+            ' Async Sub: it returns at its first Await, so the URLs arrive later; the three-second
+            ' delay below gives them time.
+            GET_REDIRECTED_URLS()
+
+            ' set exe localy
+            PUBLIC_VERSION_EXE = Assembly.GetExecutingAssembly.GetName.Version.ToString
+
+            ' wait a little
+            Await Task.Delay(3000)
+
+            'GET REMOTE VERSION
+            PUBLIC_VERSION_ONLINE = GET_FILE_STREAM(PUBLIC_VERSION_ONLINE_URL)
+
+        Catch ex As Exception
+        End Try
+
+    End Sub
+
+    '' get more urls
+    Private Async Sub GET_REDIRECTED_URLS()
+
+        Try
+
+            PUBLIC_WEBPAGE_URL = Await GET_REDIRECTED_URL(PUBLIC_REDIRECT_URL & "mouse-spotlight-url")
+            PUBLIC_VERSION_ONLINE_URL = Await GET_REDIRECTED_URL(PUBLIC_REDIRECT_URL & "mouse-spotlight-version-1")
+
+        Catch ex As Exception
+        End Try
+
+    End Sub
+
+    ' get redirection URL
+    Public Async Function GET_REDIRECTED_URL(URL As String) As Task(Of String)
+
+        Dim GET_URL As String = URL
+        Dim VALUE As String
+        Dim FALLBACK_VALUE As String = ""
+
+        Using MAIN_CLIENT = New HttpClient()
+
+            Using RESPONSE As HttpResponseMessage = Await MAIN_CLIENT.GetAsync(GET_URL)
+
+                Using CONTENT_DATA As HttpContent = RESPONSE.Content
+
+                    VALUE = Await CONTENT_DATA.ReadAsStringAsync()
+
+                    ' Bodies of 10 characters or fewer, including empty ones, count as no answer
+                    ' and give an empty string.
+                    If (VALUE IsNot Nothing And VALUE.Length > 10) Then
+                        Return (VALUE.Substring(0, VALUE.Length))
+                    Else
+                        Return (FALLBACK_VALUE)
+                    End If
+
+                End Using
+
+            End Using
+
+        End Using
+
+    End Function
+
+End Module
