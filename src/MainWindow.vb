@@ -785,8 +785,12 @@ Partial Public Class MainWindow
         INFO_BLOCK.Visibility = Visibility.Visible
     End Sub
     Public Async Sub SELECT_SOUND()
+        SystemSounds.Asterisk.Play()
     End Sub
     Public Async Sub CLICK_SOUND()
+        If GLOBAL_CLICKFX = 1 Then
+            SystemSounds.Beep.Play()
+        End If
     End Sub
     Public Async Sub SHOW_COLOR_WHEEL_SHORT()
         RESET_COLOR_WHEEL()
