@@ -269,8 +269,8 @@ Partial Public Class MainWindow
             GLOBAL_CLICKFX = SET_CCLICKFX
             SET_CURSOR_ANI(GLOBAL_CLICKFX)
             GLOBAL_HOTKEY = SET_CHOTKEY
-            SET_ZOOM(GLOBAL_ZOOM)
             GLOBAL_ZOOM = SET_CZOOM
+            SET_ZOOM(GLOBAL_ZOOM)
             FIRST_RUN = False
             ' With hotkeys on, the hook listens to keys and mouse releases. With hotkeys off, it
             ' is created only for the click effect. Otherwise there is no global hook, and later
@@ -1026,8 +1026,8 @@ Partial Public Class MainWindow
             For Cycle As Long = 1 To 3
                 For [Step] As Integer = 0 To 10
                     GetCursorPos(CURSOR_POS)
-                    _x = CURSOR_POS.X
-                    _y = CURSOR_POS.Y
+                    _x = CInt(ConvertPixelsToDIPixels(CURSOR_POS.X, CInt(DPI_X)))
+                    _y = CInt(ConvertPixelsToDIPixels(CURSOR_POS.Y, CInt(DPI_Y)))
                     Left = _x - 100
                     Top = _y - 100
                     If [Step] < 50 Then
