@@ -373,6 +373,7 @@ Partial Public Class MainWindow
     Public Sub HIDE_CURSOR()
         Try
             Dim CURSOR_FILE As String = "c:\temp\InvisibleCursor.cur"
+            WRITE_CONFIG_FOLDER(Path.GetDirectoryName(CURSOR_FILE))
             If File.Exists(CURSOR_FILE) = False Then
                 File.WriteAllBytes(CURSOR_FILE, My.Resources.InvisibleCursor)
             End If
