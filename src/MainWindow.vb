@@ -1000,6 +1000,8 @@ Partial Public Class MainWindow
         GRAPHIC.InterpolationMode = InterpolationMode.HighQualityBicubic
         GRAPHIC.CopyFromScreen(CInt(Point.X - HALF_SIZE), CInt(Point.Y - HALF_SIZE), 0, 0, Bitmap.Size)
         Dispatcher.Invoke(Sub() RenderImage.Source = ImageSourceFromBitmap(Bitmap))
+        GRAPHIC.Dispose()
+        Bitmap.Dispose()
     End Sub
     ''' <summary>
     ''' Applies colour and style once, then runs 3 cycles of 11 steps with 20 ms delays, about 660

@@ -24,8 +24,9 @@ Module Version
     '''' GET FILE stream
     Public Function GET_FILE_STREAM(INPUT_FILE As String) As String
         ' NoCacheNoStore makes every check reach the server rather than a cached copy.
-        Dim DOWNLOADER As New WebClient With {.CachePolicy = New Cache.RequestCachePolicy(Cache.RequestCacheLevel.NoCacheNoStore)}
-        Return DOWNLOADER.DownloadString(INPUT_FILE)
+        Using DOWNLOADER As New WebClient With {.CachePolicy = New Cache.RequestCachePolicy(Cache.RequestCacheLevel.NoCacheNoStore)}
+            Return DOWNLOADER.DownloadString(INPUT_FILE)
+        End Using
     End Function
 
     '''' get all infos
@@ -37,15 +38,15 @@ Module Version
             PUBLIC_VERSION_ONLINE = ""
             PUBLIC_VERSION_EXE = ""
 
-            ' Async Sub: it returns at its first Await, so the URLs arrive later; the three-second
-            ' delay below gives them time.
-            GET_REDIRECTED_URLS()
+            ' Returns at its first Await; the URLs are awaited after the three-second delay below.
+            Dim REDIRECTS As Task = GET_REDIRECTED_URLS()
 
             ' set exe localy
             PUBLIC_VERSION_EXE = Assembly.GetExecutingAssembly.GetName.Version.ToString
 
             ' wait a little
             Await Task.Delay(3000)
+            Await REDIRECTS
 
             'GET REMOTE VERSION
             PUBLIC_VERSION_ONLINE = GET_FILE_STREAM(PUBLIC_VERSION_ONLINE_URL)
@@ -56,7 +57,7 @@ Module Version
     End Sub
 
     '' get more urls
-    Private Async Sub GET_REDIRECTED_URLS()
+    Private Async Function GET_REDIRECTED_URLS() As Task
 
         Try
 
@@ -66,7 +67,7 @@ Module Version
         Catch ex As Exception
         End Try
 
-    End Sub
+    End Function
 
     ' get redirection URL
     Public Async Function GET_REDIRECTED_URL(URL As String) As Task(Of String)
