@@ -23,15 +23,15 @@ Partial Public Class MainWindow
     Public MULTI_KEY_B As Integer
     Public MY_KEY_CODE As Object
     Public MY_MOUSE_CODE As Object
-    Private ReadOnly updateKey As Action = Sub()
+    Private ReadOnly updateKeyPressed As Action = Sub()
                                      ' Skip(2) drops the first two characters of the enum name;
                                      ' for example, VcLeftAlt becomes "LeftAlt".
                                      MY_KEY_CODE = String.Format("Key: {0}", String.Concat(LastKey.ToString().Skip(2)))
                                  End Sub
-    Private ReadOnly updateKey2 As Action = Sub()
+    Private ReadOnly updateKeyReleased As Action = Sub()
                                       MY_KEY_CODE = String.Format("Key: {0}", String.Concat(LastKey.ToString().Skip(2)))
                                   End Sub
-    Private ReadOnly updateKey3 As Action = Sub()
+    Private ReadOnly updateMouse As Action = Sub()
                                       MY_MOUSE_CODE = String.Format("Key: {0}", String.Concat(LastClick.ToString().Skip(2)))
                                   End Sub
     Private Const WS_EX_TRANSPARENT As Integer = &H20
@@ -171,7 +171,7 @@ Partial Public Class MainWindow
         INFO_BLOCK.Visibility = Visibility.Hidden
         ' The colour table must be filled before SET_COLOR_CODE indexes it.
         SET_COLOR_MATRIX()
-        POS_COLOR_POINT()
+        HIDE_COLOR_WHEEL()
         Try
             Dim SET_CSTYLE As Integer = 1
             ' Entry 27 is the same colour the XAML shapes start with.
@@ -278,8 +278,8 @@ Partial Public Class MainWindow
             ' reach the UI through Dispatcher.Invoke.
             If SET_CHOTKEY = 1 Then
                 hook = New TaskPoolGlobalHook()
-                AddHandler hook.KeyPressed, AddressOf EventHandler1
-                AddHandler hook.KeyReleased, AddressOf EventHandler2
+                AddHandler hook.KeyPressed, AddressOf EventHandlerKeyPressed
+                AddHandler hook.KeyReleased, AddressOf EventHandlerKeyReleased
                 AddHandler hook.MouseReleased, AddressOf EventHandlerMouse
                 hook.RunAsync()
             ElseIf SET_CCLICKFX = 1 Then
@@ -304,7 +304,7 @@ Partial Public Class MainWindow
             Application.Current.Shutdown()
         End Try
     End Sub
-    Public Sub POS_COLOR_POINT()
+    Public Sub HIDE_COLOR_WHEEL()
         COLOR_WHEEL.Visibility = Visibility.Hidden
         RESET_COLOR_WHEEL()
     End Sub
@@ -403,16 +403,16 @@ Partial Public Class MainWindow
             PLAY_CLICK = True
         End If
         CLICK_SOUND()
-        Application.Current.Dispatcher.Invoke(updateKey3)
+        Application.Current.Dispatcher.Invoke(updateMouse)
     End Sub
-    Public Sub EventHandler1(sender As Object, e As KeyboardHookEventArgs)
+    Public Sub EventHandlerKeyPressed(sender As Object, e As KeyboardHookEventArgs)
         LastKey = e.Data.KeyCode
         If LastKey = KeyCode.VcLeftAlt Then
             MULTI_KEY_A = LastKey
         End If
-        Application.Current.Dispatcher.Invoke(updateKey)
+        Application.Current.Dispatcher.Invoke(updateKeyPressed)
     End Sub
-    Public Sub EventHandler2(sender As Object, e As KeyboardHookEventArgs)
+    Public Sub EventHandlerKeyReleased(sender As Object, e As KeyboardHookEventArgs)
         LastKey = e.Data.KeyCode
         MULTI_KEY_B = LastKey
         ' B is set to the released key before A is cleared, and KEYBOARD_HOOK runs afterwards.
@@ -421,11 +421,11 @@ Partial Public Class MainWindow
         If LastKey = KeyCode.VcLeftAlt Then
             MULTI_KEY_A = -999
         End If
-        Application.Current.Dispatcher.Invoke(updateKey2)
+        Application.Current.Dispatcher.Invoke(updateKeyReleased)
         KEYBOARD_HOOK()
     End Sub
     ''' <summary>
-    ''' Runs on the hook thread, called from EventHandler2 after a key release. MULTI_KEY_A holds
+    ''' Runs on the hook thread, called from EventHandlerKeyReleased after a key release. MULTI_KEY_A holds
     ''' the code stored on press and MULTI_KEY_B the key just released. The SWITCH_ methods only
     ''' change fields, and the render loop applies them on its next tick.
     ''' </summary>
