@@ -109,8 +109,7 @@ Partial Public Class MainWindow
     ''' 1000. A DPI of 0 gives Infinity or NaN, and the caller's CInt then throws.
     ''' </summary>
     Public Shared Function ConvertPixelsToDIPixels(ByVal pixels As Integer, ByVal DPI As Integer) As Double
-        Dim result As Double = pixels * 96 / DPI
-        Return result
+        Return pixels * 96 / DPI
     End Function
     ''' <summary>
     ''' ORs the flag into the existing extended style, so the other bits stay set. With this
@@ -456,8 +455,7 @@ Partial Public Class MainWindow
             ' runs.
             SHOW_CURSOR()
             SELECT_SOUND()
-            Dim TP = Process.GetProcesses()
-            For Each cProcess In TP
+            For Each cProcess In Process.GetProcesses()
                 If cProcess.ProcessName = "mouse-spotlight" Then
                     cProcess.Kill()
                 End If
@@ -709,8 +707,7 @@ Partial Public Class MainWindow
     Public Sub GET_LOCAL_CONFIG()
         Try
             If File.Exists(PUBLIC_CONFIG_FILE) Then
-                Dim XG As Object = IMPORT_TEXT_FILE(PUBLIC_CONFIG_FILE)
-                PUBLIC_CONFIG = Split(XG, ";")
+                PUBLIC_CONFIG = Split(IMPORT_TEXT_FILE(PUBLIC_CONFIG_FILE), ";")
             End If
         Catch ex As Exception
         End Try
@@ -932,10 +929,10 @@ Partial Public Class MainWindow
             Left = 0
             Top = 0
             Dim CURSOR_POS As POINT
-            Dim HDC As IntPtr = CType(GetDC(0), IntPtr)
-            Dim DpiX As Long = GetDeviceCaps(CType(HDC, Long), 88)
-            Dim DpiY As Long = GetDeviceCaps(CType(HDC, Long), 88)
-            ReleaseDC(0, CType(HDC, Long))
+            Dim HDC As Long = GetDC(0)
+            Dim DpiX As Long = GetDeviceCaps(HDC, 88)
+            Dim DpiY As Long = GetDeviceCaps(HDC, 88)
+            ReleaseDC(0, HDC)
             Do
                 SET_COLOR_CODE(GLOBAL_COLOR_KEY)
                 SET_STYLE(GLOBAL_STYLE)
@@ -1014,10 +1011,10 @@ Partial Public Class MainWindow
             Left = 0
             Top = 0
             Dim CURSOR_POS As POINT
-            Dim HDC As IntPtr = CType(GetDC(0), IntPtr)
-            Dim DPI_X As Long = GetDeviceCaps(CType(HDC, Long), 88)
-            Dim DPI_Y As Long = GetDeviceCaps(CType(HDC, Long), 88)
-            ReleaseDC(0, CType(HDC, Long))
+            Dim HDC As Long = GetDC(0)
+            Dim DPI_X As Long = GetDeviceCaps(HDC, 88)
+            Dim DPI_Y As Long = GetDeviceCaps(HDC, 88)
+            ReleaseDC(0, HDC)
             GetCursorPos(CURSOR_POS)
             _x = CInt(ConvertPixelsToDIPixels(CURSOR_POS.X, CInt(DPI_X)))
             _y = CInt(ConvertPixelsToDIPixels(CURSOR_POS.Y, CInt(DPI_Y)))

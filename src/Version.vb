@@ -72,13 +72,12 @@ Module Version
     ' get redirection URL
     Public Async Function GET_REDIRECTED_URL(URL As String) As Task(Of String)
 
-        Dim GET_URL As String = URL
         Dim VALUE As String
         Dim FALLBACK_VALUE As String = ""
 
         Using MAIN_CLIENT = New HttpClient()
 
-            Using RESPONSE As HttpResponseMessage = Await MAIN_CLIENT.GetAsync(GET_URL)
+            Using RESPONSE As HttpResponseMessage = Await MAIN_CLIENT.GetAsync(URL)
 
                 Using CONTENT_DATA As HttpContent = RESPONSE.Content
 
@@ -87,9 +86,9 @@ Module Version
                     ' Bodies of 10 characters or fewer, including empty ones, count as no answer
                     ' and give an empty string.
                     If (VALUE IsNot Nothing And VALUE.Length > 10) Then
-                        Return (VALUE.Substring(0, VALUE.Length))
+                        Return VALUE
                     Else
-                        Return (FALLBACK_VALUE)
+                        Return FALLBACK_VALUE
                     End If
 
                 End Using
