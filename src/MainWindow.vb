@@ -355,10 +355,10 @@ Partial Public Class MainWindow
     Public Sub SHOW_CURSOR()
         Try
             DestroyCursor(cursorHandle)
-            SetSystemCursor(LoadCursor(IntPtr.Zero, 32512), OCR_NORMAL)
-            SetSystemCursor(LoadCursor(IntPtr.Zero, 32513), OCR_IBEAM)
-            SetSystemCursor(LoadCursor(IntPtr.Zero, 32515), OCR_CROSS)
-            SetSystemCursor(LoadCursor(IntPtr.Zero, 32649), OCR_HAND)
+            SetSystemCursor(LoadCursor(IntPtr.Zero, OCR_NORMAL), OCR_NORMAL)
+            SetSystemCursor(LoadCursor(IntPtr.Zero, OCR_IBEAM), OCR_IBEAM)
+            SetSystemCursor(LoadCursor(IntPtr.Zero, OCR_CROSS), OCR_CROSS)
+            SetSystemCursor(LoadCursor(IntPtr.Zero, OCR_HAND), OCR_HAND)
             SystemParametersInfo(&H57, &H0, Nothing, &H0)
             MOUSE_HIDE_CHANGE = False
         Catch ex As Exception
@@ -380,10 +380,10 @@ Partial Public Class MainWindow
             If cursorHandle = IntPtr.Zero Then
                 MessageBox.Show(CURSOR_FILE)
             End If
-            SetSystemCursor(cursorHandle, 32512)
-            SetSystemCursor(cursorHandle, 32513)
-            SetSystemCursor(cursorHandle, 32515)
-            SetSystemCursor(cursorHandle, 32649)
+            SetSystemCursor(cursorHandle, OCR_NORMAL)
+            SetSystemCursor(cursorHandle, OCR_IBEAM)
+            SetSystemCursor(cursorHandle, OCR_CROSS)
+            SetSystemCursor(cursorHandle, OCR_HAND)
             MOUSE_HIDE_CHANGE = True
         Catch ex As Exception
             MsgBox("Mouse Pointer Cursor Hide Error! Try to Run App as Administrator." + vbCrLf + ex.Message, MsgBoxStyle.Critical, "MOUSE-SPOTLIGHT | GARTEVO.COM")
@@ -429,27 +429,27 @@ Partial Public Class MainWindow
     ''' change fields, and the render loop applies them on its next tick.
     ''' </summary>
     Public Sub KEYBOARD_HOOK()
-        If MULTI_KEY_A = 56 And MULTI_KEY_B = 44 Or MULTI_KEY_A = 4 And MULTI_KEY_B = 56 Then
+        If MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 44 Or MULTI_KEY_A = 4 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             SWITCH_ZOOM()
             SELECT_SOUND()
-        ElseIf MULTI_KEY_A = 56 And MULTI_KEY_B = 50 Or MULTI_KEY_A = 50 And MULTI_KEY_B = 56 Then
+        ElseIf MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 50 Or MULTI_KEY_A = 50 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             PLAY_CLICK = True
             SWITCH_CLICK_ANIMATION()
             SELECT_SOUND()
-        ElseIf MULTI_KEY_A = 56 And MULTI_KEY_B = 46 Or MULTI_KEY_A = 46 And MULTI_KEY_B = 56 Then
+        ElseIf MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 46 Or MULTI_KEY_A = 46 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             SWITCH_COLOR_UP()
             SELECT_SOUND()
-        ElseIf MULTI_KEY_A = 56 And MULTI_KEY_B = 31 Or MULTI_KEY_A = 31 And MULTI_KEY_B = 56 Then
+        ElseIf MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 31 Or MULTI_KEY_A = 31 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             SWITCH_STYLE()
             SELECT_SOUND()
-        ElseIf MULTI_KEY_A = 56 And MULTI_KEY_B = 24 Or MULTI_KEY_A = 24 And MULTI_KEY_B = 56 Then
+        ElseIf MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 24 Or MULTI_KEY_A = 24 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             SWITCH_OPACITY()
             SELECT_SOUND()
-        ElseIf MULTI_KEY_A = 56 And MULTI_KEY_B = 23 Or MULTI_KEY_A = 23 And MULTI_KEY_B = 56 Then
+        ElseIf MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 23 Or MULTI_KEY_A = 23 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             ' Only raises the flag, because the dialog must be opened on the UI thread; the render
             ' loop checks it and calls SHOW_INFO_FORM.
             CORE.SHOW_INFO = True
-        ElseIf MULTI_KEY_A = 56 And MULTI_KEY_B = 16 Or MULTI_KEY_A = 16 And MULTI_KEY_B = 56 Then
+        ElseIf MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 16 Or MULTI_KEY_A = 16 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             ' The system cursors are restored before the kill, so they are not left invisible.
             ' Every process with this name ends, including this one, so nothing after the loop
             ' runs.
@@ -460,7 +460,7 @@ Partial Public Class MainWindow
                     cProcess.Kill()
                 End If
             Next
-        ElseIf MULTI_KEY_A = 56 And MULTI_KEY_B = 61007 Or MULTI_KEY_A = 61007 And MULTI_KEY_B = 56 Then
+        ElseIf MULTI_KEY_A = KeyCode.VcLeftAlt And MULTI_KEY_B = 61007 Or MULTI_KEY_A = 61007 And MULTI_KEY_B = KeyCode.VcLeftAlt Then
             SWITCH_CURSOR()
             SELECT_SOUND()
         End If
